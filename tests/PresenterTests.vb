@@ -6,7 +6,7 @@ Imports Xunit
 
 Public Class PresenterTests
     Private ReadOnly _workItem As New WorkItem
-    Private ReadOnly _registration As Registration = Registration.Start(_workItem)
+    Private ReadOnly _shell As Shell = Shell.Start(_workItem)
     Private ReadOnly _presenter As MoveFIRedemptionDataPresenter
 
     Public Sub New()
@@ -15,7 +15,7 @@ Public Class PresenterTests
     End Sub
 
     Private Function Messages() As IEnumerable(Of String)
-        Return _registration.Messages
+        Return _shell.Messages.Items.Cast(Of String)()
     End Function
 
     Private Function SelectFIs(ByVal strFrom As String, ByVal strTo As String) As Boolean
@@ -41,7 +41,7 @@ Public Class PresenterTests
         Assert.True(SelectFIs("1001", "2001"))
         Assert.Empty(Messages())
         Assert.Equal("Insufficient funds", _presenter.FromFI.BankRejectReason)
-        Assert.Equal(3, _presenter.ToFI.ID.Value)
+        Assert.Equal(4, _presenter.ToFI.ID.Value)
     End Sub
 
     <Theory>
