@@ -76,7 +76,6 @@ End Namespace
 
 Namespace Global.TALMEBEX.Infrastructure.Interface.Common
 
-    ''' <summary>Parameters is a copy, since callers clear and reuse the fields list.</summary>
     Public Class WICValidationResult
         Inherits ValidationResult
 

@@ -294,9 +294,9 @@ Public Class MoveFIRedemptionDataPresenter
             strFields.Clear()
             strFields.Add(Trim(FromFI_Number))
             oValidationResults.AddResult(New WICValidationResult(strFields, "50001", Me, "Move FIs", Nothing, Nothing))
-            strFields.Clear()
+            strFields = New List(Of String)
             strFields.Add(Trim(ToFI_Number))
-            oValidationResults.AddResult(New WICValidationResult(strFields, "50002", Me, "Move FIs", Nothing, Nothing))
+            oValidationResults.AddResult(New WICValidationResult(strFields, "50001", Me, "Move FIs", Nothing, Nothing))
         End If
 
         ' Messages

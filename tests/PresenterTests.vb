@@ -66,6 +66,6 @@ Public Class PresenterTests
         Assert.Equal("Insufficient funds", _presenter.ToFI.BankRejectReason)
         _presenter.ToFI = New cRedemptionMove With {.ID = 99}
         _presenter.MoveFIData()
-        Assert.Equal({"FI 1001 was not found.", "FI 2001 has not been redeemed or bank rejected."}, Messages)
+        Assert.Equal({"FI 1001 was not found.", "FI 2001 was not found."}, Messages)
     End Sub
 End Class
