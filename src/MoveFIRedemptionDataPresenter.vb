@@ -2,7 +2,7 @@ Option Explicit On
 Option Strict On
 Option Infer Off
 
-Imports system.Text
+Imports System.Text
 Imports TALMEBEX.Infrastructure.Interface
 Imports TALMEBEX.Infrastructure.Interface.BusinessEntities
 Imports TALMEBEX.Infrastructure.Interface.Enums
@@ -111,9 +111,9 @@ Public Class MoveFIRedemptionDataPresenter
 
         ' The number is passed in once through root state. It is removed so a later opening of
         ' the screen does not prefill it again.
-        Dim iFiNr As Object = WorkItem.RootWorkItem.State("FI_Nr")
-        If Not iFiNr Is Nothing Then
-            FromFI_Number = DirectCast(iFiNr, String)
+        Dim oFiNr As Object = WorkItem.RootWorkItem.State("FI_Nr")
+        If Not oFiNr Is Nothing Then
+            FromFI_Number = DirectCast(oFiNr, String)
             WorkItem.RootWorkItem.State.Remove("FI_Nr")
         End If
     End Sub
@@ -189,7 +189,7 @@ Public Class MoveFIRedemptionDataPresenter
         Dim oEntity As cRedemptionMoveDataSetEntity = _translator.Translate(Of cRedemptionMoveDataSetEntity)(oData)
         If oEntity.cRedemptionMoveList.Count > 0 Then
             Dim ht As New Hashtable
-            Dim oType As cRedemptionMove
+            Dim oToFI As cRedemptionMove
             ht.Add("WhichFI", "FROM")
             FromFI = oEntity.cRedemptionMoveList.FindFirstInTheList(ht)
             strFields.Clear()
@@ -212,11 +212,11 @@ Public Class MoveFIRedemptionDataPresenter
             End If
             ht.Clear()
             ht.Add("WhichFI", "TO")
-            oType = Nothing
-            oType = oEntity.cRedemptionMoveList.FindFirstInTheList(ht)
+            oToFI = Nothing
+            oToFI = oEntity.cRedemptionMoveList.FindFirstInTheList(ht)
             ' ToFI is assigned only when found, so its field stays Nothing on a miss.
-            If oType IsNot Nothing Then
-                ToFI = oType
+            If oToFI IsNot Nothing Then
+                ToFI = oToFI
             End If
             strFields = New List(Of String)
             strFields.Add(Trim(ToFI_Number))
@@ -224,7 +224,7 @@ Public Class MoveFIRedemptionDataPresenter
                 strFields.Clear()
                 strFields.Add(Trim("To FI Number"))
                 oValidationResults.AddResult(New WICValidationResult(strFields, "50006", Me, "Move FIs", Nothing, Nothing))
-            ElseIf oType Is Nothing Then
+            ElseIf oToFI Is Nothing Then
                 oValidationResults.AddResult(New WICValidationResult(strFields, "50001", Me, "Move FIs", Nothing, Nothing))
             Else
                 ToFI.BankRejectReason = Trim(BankRejectReason(Trim(ToFI.BankRejectCd)))
