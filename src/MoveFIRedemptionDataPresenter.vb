@@ -196,7 +196,7 @@ Public Class MoveFIRedemptionDataPresenter
             strFields.Add(Trim(FromFI_Number))
             If FromFI_Number.Trim.Length = 0 Then
                 strFields.Clear()
-                strFields.Add(Trim("From FI Number"))
+                strFields.Add("From FI Number")
                 oValidationResults.AddResult(New WICValidationResult(strFields, "50006", Me, "Move FIs", Nothing, Nothing))
             ElseIf _fromFIentity Is Nothing Then
                 oValidationResults.AddResult(New WICValidationResult(strFields, "50001", Me, "Move FIs", Nothing, Nothing))
@@ -212,7 +212,6 @@ Public Class MoveFIRedemptionDataPresenter
             End If
             ht.Clear()
             ht.Add("WhichFI", "TO")
-            oToFI = Nothing
             oToFI = oEntity.cRedemptionMoveList.FindFirstInTheList(ht)
             ' ToFI is assigned only when found, so its field stays Nothing on a miss.
             If oToFI IsNot Nothing Then
@@ -222,7 +221,7 @@ Public Class MoveFIRedemptionDataPresenter
             strFields.Add(Trim(ToFI_Number))
             If ToFI_Number.Trim.Length = 0 Then
                 strFields.Clear()
-                strFields.Add(Trim("To FI Number"))
+                strFields.Add("To FI Number")
                 oValidationResults.AddResult(New WICValidationResult(strFields, "50006", Me, "Move FIs", Nothing, Nothing))
             ElseIf oToFI Is Nothing Then
                 oValidationResults.AddResult(New WICValidationResult(strFields, "50001", Me, "Move FIs", Nothing, Nothing))
@@ -374,8 +373,7 @@ Public Class MoveFIRedemptionDataPresenter
     ''' </summary>
     Friend Function SetSecurity(ByVal viewName As String) As IUnitAccess
         Dim oService As ISecurityService = WorkItem.Services.Get(Of ISecurityService)(True)
-        Dim oUnit As IUnitAccess = oService.GetUnitPermission(viewName)
-        Return oUnit
+        Return oService.GetUnitPermission(viewName)
     End Function
 #End Region
 
